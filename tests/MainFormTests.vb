@@ -62,6 +62,10 @@ Public Class MainFormTests
         Dim Empty As MainForm = Started()
         Assert.Empty(Empty.DeviceNamesComboBox.Items)
         Assert.False(Empty.ProgramButton.Enabled Or Empty.ResetButton.Enabled)
+
+        ' A name longer than the form's name buffer is a driver error.
+        Environment.SetEnvironmentVariable("MORPHPRG_MODULES", "Loader=FT000003;" & New String("X"c, 60) & "=FT000004")
+        Assert.Equal("buffer too small", Shown(Sub() Started()))
     End Sub
 
     <Fact>
