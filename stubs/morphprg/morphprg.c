@@ -48,7 +48,7 @@ static int is_attached(const char *name, const char *serial)
 {
     char n[MAX_TEXT], s[MAX_TEXT];
     for (int i = 0; module_at(i, n, s); i++)
-        if (strcmp(n, name) == 0 && (serial == NULL || strcmp(s, serial) == 0))
+        if (strcmp(n, name) == 0 && strcmp(s, serial) == 0)
             return 1;
     return 0;
 }
@@ -113,7 +113,7 @@ int GetMorphICDeviceSerialNumber(const char *name, int index, char *serial, int 
     for (int i = 0; module_at(i, n, s); i++)
         if (strcmp(n, name) == 0 && found++ == index)
             return copy_out(s, serial, size);
-    return is_attached(name, NULL) ? INVALID_INDEX : DEVICE_NOT_FOUND;
+    return found > 0 ? INVALID_INDEX : DEVICE_NOT_FOUND;
 }
 
 int OpenSpecifiedMorphICDevice(const char *name, const char *serial, long long *handle)
