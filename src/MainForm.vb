@@ -113,8 +113,7 @@ Partial Public Class MainForm
     End Function
 
     ''' <summary>
-    ''' The match is by substring, so a name contained in any listed "Name(Serial)" entry counts as
-    ''' present.
+    ''' A name counts as present when a listed "Name(Serial)" entry starts with it and its "(".
     ''' </summary>
     Private Function IsDevicePresentInDeviceNamesComboBox(ByRef DeviceName As String) As Boolean
         'This function answers the question:
@@ -132,7 +131,7 @@ Partial Public Class MainForm
                 DeviceNamesComboBoxItem = DeviceNamesComboBox.Items(Index)
                 DeviceNamesComboBoxItemString = DeviceNamesComboBoxItem.ToString
                 If DeviceNamesComboBoxItemString <> vbNullString Then
-                    If DeviceNamesComboBoxItemString.IndexOf(DeviceName) <> -1 Then
+                    If DeviceNamesComboBoxItemString.StartsWith(DeviceName & "(", StringComparison.Ordinal) Then
                         'Device already present
                         PresentFlag = True
                     End If
@@ -208,7 +207,7 @@ Partial Public Class MainForm
 
         'Open a standard windows file browsing box and requests the user to enter a filename.  
         'All this functionality is built into the dialog box 
-        MyFileDialog.InitialDirectory = Application.ExecutablePath
+        MyFileDialog.InitialDirectory = Application.StartupPath
         MyFileDialog.Filter = "RBF)|*.rbf"
         MyFileDialog.FilterIndex = 0
         MyFileDialog.RestoreDirectory = True

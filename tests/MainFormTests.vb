@@ -63,6 +63,10 @@ Public Class MainFormTests
         Assert.Empty(Empty.DeviceNamesComboBox.Items)
         Assert.False(Empty.ProgramButton.Enabled Or Empty.ResetButton.Enabled)
 
+        ' A name contained in an entry listed before it is still another module.
+        Environment.SetEnvironmentVariable("MORPHPRG_MODULES", "MorphIC-II=FT000005;MorphIC=FT000001")
+        Assert.Equal({"MorphIC-II(FT000005)", "MorphIC(FT000001)"}, Started().DeviceNamesComboBox.Items.Cast(Of String)())
+
         ' A name longer than the form's name buffer is a driver error.
         Environment.SetEnvironmentVariable("MORPHPRG_MODULES", "Loader=FT000003;" & New String("X"c, 60) & "=FT000004")
         Assert.Equal("buffer too small", Shown(Sub() Started()))
