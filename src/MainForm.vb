@@ -150,7 +150,7 @@ Partial Public Class MainForm
         ' DLL, so ConvertDLLStringToVBString always finds a terminator inside it.
         Dim DeviceName As String = New String(Chr(0), MAX_NUM_DEVICE_NAME_CHARS)
         Dim FormattedStringItem As String
-        Dim AADeviceNameVBString As String
+        Dim DeviceNameVBString As String
         Dim SerialNumberVBString As String
         Dim DeviceIndex As Integer = 0
         Dim SerialNumberIndex As Integer = 0
@@ -171,10 +171,10 @@ Partial Public Class MainForm
                     ' The serial count is asked for with the raw null-padded buffer, not with the
                     ' trimmed name.
                     StatusCode = GetNumMorphICDeviceSerialNumbers(DeviceName, nSerialNumbersReturned)
-                    AADeviceNameVBString = New String(ConvertDLLStringToVBString(DeviceName))
+                    DeviceNameVBString = New String(ConvertDLLStringToVBString(DeviceName))
                     ' All serial numbers for one name are listed in a single pass. This check
                     ' keeps a name that the driver reports more than once from being listed twice.
-                    If (IsDevicePresentInDeviceNamesComboBox(AADeviceNameVBString) = False) Then
+                    If (IsDevicePresentInDeviceNamesComboBox(DeviceNameVBString) = False) Then
                         If nSerialNumbersReturned > 0 Then
                             For SerialNumberIndex = 0 To (nSerialNumbersReturned - 1)
                                 StatusCode = GetMorphICDeviceSerialNumber(DeviceName, SerialNumberIndex, SerialNumber, MAX_NUM_SERIAL_NUMBER_CHARS)
@@ -182,7 +182,7 @@ Partial Public Class MainForm
                                     SerialNumberVBString = New String(ConvertDLLStringToVBString(SerialNumber))
                                     ' OpenSelectedMorphTypeDevice parses this "Name(Serial)"
                                     ' format back, so a name must not contain "(" or ")".
-                                    FormattedStringItem = AADeviceNameVBString & "(" & SerialNumberVBString & ")"
+                                    FormattedStringItem = DeviceNameVBString & "(" & SerialNumberVBString & ")"
                                     DeviceNamesComboBox.Items.Add(FormattedStringItem)
                                 End If
                             Next SerialNumberIndex
