@@ -171,7 +171,7 @@ Partial Public Class MainForm
                     ' The serial count is asked for with the raw null-padded buffer, not with the
                     ' trimmed name.
                     StatusCode = GetNumMorphICDeviceSerialNumbers(DeviceName, nSerialNumbersReturned)
-                    DeviceNameVBString = New String(ConvertDLLStringToVBString(DeviceName))
+                    DeviceNameVBString = ConvertDLLStringToVBString(DeviceName)
                     ' All serial numbers for one name are listed in a single pass. This check
                     ' keeps a name that the driver reports more than once from being listed twice.
                     If (IsDevicePresentInDeviceNamesComboBox(DeviceNameVBString) = False) Then
@@ -179,7 +179,7 @@ Partial Public Class MainForm
                             For SerialNumberIndex = 0 To (nSerialNumbersReturned - 1)
                                 StatusCode = GetMorphICDeviceSerialNumber(DeviceName, SerialNumberIndex, SerialNumber, MAX_NUM_SERIAL_NUMBER_CHARS)
                                 If StatusCode = SUCCESS Then
-                                    SerialNumberVBString = New String(ConvertDLLStringToVBString(SerialNumber))
+                                    SerialNumberVBString = ConvertDLLStringToVBString(SerialNumber)
                                     ' OpenSelectedMorphTypeDevice parses this "Name(Serial)"
                                     ' format back, so a name must not contain "(" or ")".
                                     FormattedStringItem = DeviceNameVBString & "(" & SerialNumberVBString & ")"
