@@ -180,7 +180,7 @@ Partial Public Class MainForm
                                 StatusCode = GetMorphICDeviceSerialNumber(DeviceName, SerialNumberIndex, SerialNumber, MAX_NUM_SERIAL_NUMBER_CHARS)
                                 If StatusCode = SUCCESS Then
                                     SerialNumberVBString = ConvertDLLStringToVBString(SerialNumber)
-                                    ' OpenSelectedMorphTypeDevice parses this "Name(Serial)"
+                                    ' OpenSelectedMorphICDevice parses this "Name(Serial)"
                                     ' format back, so a name must not contain "(" or ")".
                                     FormattedStringItem = DeviceNameVBString & "(" & SerialNumberVBString & ")"
                                     DeviceNamesComboBox.Items.Add(FormattedStringItem)
@@ -228,7 +228,7 @@ Partial Public Class MainForm
     ''' the close fails, its status is returned and nothing is opened. If the item has no
     ''' parentheses, SUCCESS is returned while mpHandle stays 0.
     ''' </summary>
-    Private Function OpenSelectedMorphTypeDevice(ByRef DeviceNameSerialNumber As String) As Integer
+    Private Function OpenSelectedMorphICDevice(ByRef DeviceNameSerialNumber As String) As Integer
         Dim DeviceNameLength As Integer
         Dim SerialNumberLength As Integer
         Dim StatusCode As Integer = SUCCESS
@@ -271,10 +271,10 @@ Partial Public Class MainForm
         DeviceItem = DeviceNamesComboBox.SelectedItem
         'The following statement creates device name serial number string.
         'This is still assuming that DeviceName doesn't have any '(' or ')' the takes into consideration when
-        'OpenSelectedMorphTypeDevice parses the string.
+        'OpenSelectedMorphICDevice parses the string.
         DeviceItemString = DeviceItem.ToString
         If DeviceItemString <> vbNullString Then
-            StatusCode = OpenSelectedMorphTypeDevice(DeviceItemString)
+            StatusCode = OpenSelectedMorphICDevice(DeviceItemString)
             ' Buttons are only enabled here; after a later failed open the handle may be 0, and
             ' the click handlers then do nothing.
             If StatusCode = SUCCESS Then
