@@ -352,7 +352,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub MainForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.Text = "Morph-IC Configuration Data Loader V1.0"
+        Me.Text = App_Title & Version_Num
     End Sub
 
 #End Region
