@@ -93,7 +93,6 @@ Partial Public Class MainForm
     Private Function ConvertDLLStringToVBString(ByRef DLLString As String) As String
         Dim Counter As Integer = 0
         Dim VBString() As Char
-        Dim ReturnString As String
 
         'Find the length of the string
         Do While DLLString.Chars(Counter) <> vbNullChar
@@ -108,8 +107,7 @@ Partial Public Class MainForm
             Counter = Counter + 1
         Loop
 
-        ReturnString = New String(VBString)
-        Return ReturnString
+        Return New String(VBString)
     End Function
 
     ''' <summary>
